@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="BillingNewRegistration.aspx.vb"
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="BillingNewRegistration.aspx.vb"
     Inherits="Billing_BillingNewRegistration" %>
 
 <!DOCTYPE html>
@@ -60,7 +60,7 @@
     <div id="SummaryDiv" style="box-sizing: border-box; width: 100%; height: 88vh">
         <div id="divMessage" class="divNormalMessage" style="display: none">
         </div>
-        <div runat="server" class="TitleDisplay" style="height: 20px; line-height: 18px; width: 100%;" id="Title">
+        <div class="TitleDisplay" style="height: 20px; line-height: 18px; width: 100%;" id="Title">
             <img src="Information.png" style="float: left; margin-top: 1px;" />
         </div>
         <asp:UpdatePanel runat="server" ID="UpdatePanel1">
