@@ -244,7 +244,7 @@ Partial Class Billing_BillingNewRegistration
             If validateEmiratesID() Then
                 PatientDto.PtCivilCardNo = PttxtEmiratesID.Value
             Else
-                _genfun.RunScript(Me, "ShowErrors('Warning','National id is not a valid format.');", False)
+                _genfun.RunScript(Me, "ShowError('Warning','National id is not a valid format.');", False)
                 PatientDto.PtCivilCardNo = ""
                 PttxtEmiratesID.Focus()
                 Exit Sub
@@ -412,6 +412,7 @@ Partial Class Billing_BillingNewRegistration
                     If dtList.Rows.Count > 0 Then
                         RptPatientData.DataSource = dtList
                         RptPatientData.DataBind()
+                        btnloadpatient.Style.Add("display", "block")
                         Exit Sub
                     End If
                 End If
@@ -443,6 +444,11 @@ Partial Class Billing_BillingNewRegistration
             genfun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
         End Try
 
+    End Sub
+
+    Protected Sub btnloadpatient_ServerClick(sender As Object, e As EventArgs) Handles btnloadpatient.ServerClick
+        hidcontinuereg.Value = "Y"
+        btnRegistration_ServerClick(sender, e)
     End Sub
 
     Private Sub RunScript(ByVal Script As String, Optional ByVal addScriptTag As Boolean = False)
@@ -501,6 +507,7 @@ Partial Class Billing_BillingNewRegistration
             End If
             btnRegistration.Style.Add("display", "block")
             btnUpdatePatient.Style.Add("display", "none")
+            btnloadpatient.Style.Add("display", "none")
         Catch ex As Exception
             Dim genFunc As New GenFunction
             genFunc.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
@@ -883,7 +890,7 @@ Partial Class Billing_BillingNewRegistration
             If validateEmiratesID() Then
                 PatientDto.PtCivilCardNo = PttxtEmiratesID.Value
             Else
-                _genfun.RunScript(Me, "ShowErrors('Warning','National id is not a valid format.');", False)
+                _genfun.RunScript(Me, "ShowError('Warning','National id is not a valid format.');", False)
                 PatientDto.PtCivilCardNo = ""
                 PttxtEmiratesID.Focus()
                 Exit Sub
@@ -1466,6 +1473,7 @@ Partial Class Billing_BillingNewRegistration
 
             _genfun.CheckSession()
             If Not IsPostBack Then
+                ViewState("Mandatory") = New RegistrationBLL().GetMandatoryFieldList("NEW REGISTATION (BILLING)")
                 getSalutation()
                 LoadPatient()
                 Reset_Control(UpdatePanel1)

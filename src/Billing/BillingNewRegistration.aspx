@@ -47,6 +47,8 @@
     </script>
 </head>
 <body>
+    <div id="divconfirmation" style="display: none">
+    </div>
     <form id="form1" runat="server">
     <asp:ScriptManager runat="server" ID="ScriptManager1">
     </asp:ScriptManager>
@@ -62,6 +64,7 @@
         </div>
         <div class="TitleDisplay" style="height: 20px; line-height: 18px; width: 100%;" id="Title">
             <img src="Information.png" style="float: left; margin-top: 1px;" />
+            <span id="lblServerTime" style="float: right;"></span>
         </div>
         <asp:UpdatePanel runat="server" ID="UpdatePanel1">
             <ContentTemplate>
