@@ -10,9 +10,12 @@
     <link href="../css/EMRPatientRecord.css" rel="stylesheet" type="text/css" />
     <link href="../jqueryui/css/cupertino/jquery-ui-1.10.0.custom.min.css" rel="stylesheet"
         type="text/css" />
+    <script type="text/javascript" src="../jqueryui/js/jquery.min.js"></script>
+    <script type="text/javascript" src="../jqueryui/js/jquery-ui.min.js"></script>
     <script type="text/javascript" src="../jqueryui/js/jquery.datetimepicker.js" charset="utf-8"></script>
-    <link href="../CSS/jquery.datetimepicker.css" rel="stylesheet" type="text/css" />
-    <link href="../CSS/jquery-DT-pagination.css" rel="stylesheet" type="text/css" />
+    <script type="text/javascript" src="BillingNewRegistration.js"></script>
+    <link href="../css/jquery.datetimepicker.css" rel="stylesheet" type="text/css" />
+    <link href="../css/jquery-DT-pagination.css" rel="stylesheet" type="text/css" />
     <script type="text/javascript">
         var splitcount = -1;
         var tempIDTextboxName = 'hdnPT_testText';
