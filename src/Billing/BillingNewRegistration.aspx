@@ -363,7 +363,11 @@
                                 </FooterTemplate>
                                             </asp:Repeater>
                         </div>
+                                    </td>
+                                </tr>
+                            </table>
                     </div>
+                </div>
                 </div>
             </ContentTemplate>
         </asp:UpdatePanel>
