@@ -506,7 +506,10 @@ Partial Class Billing_BillingNewRegistration
                 PttxtMobile.Attributes.Add("maxlength", "20")
             End If
             btnRegistration.Style.Add("display", "block")
+            ' Remove first: Mono's style collection keeps the markup's display after ViewState restores another one.
+            btnUpdatePatient.Style.Remove("display")
             btnUpdatePatient.Style.Add("display", "none")
+            btnloadpatient.Style.Remove("display")
             btnloadpatient.Style.Add("display", "none")
         Catch ex As Exception
             Dim genFunc As New GenFunction
