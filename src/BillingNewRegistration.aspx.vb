@@ -491,6 +491,9 @@ Partial Class Billing_BillingNewRegistration
             PtcmbPatientType.SelectedIndex = 0
             PttxtMiddleName.Value = ""
             PttxtRefMrnNo.Value = ""
+            chkforeigner.Checked = False
+            txtPassportNo.Value = ""
+            txtExpDate.Value = ""
             hidcontinuereg.Value = ""
             hidregwithemiratedid.Value = ""
             lblPatientID.InnerText = ""
