@@ -9,7 +9,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         Public Property PTC_NEWSACODE As String
         Public Property PTC_OLDSEX As String
         Public Property PTC_NEWSEX As String
-        Public Property PTD_OLDDOB As Date?
+        Public Property PTD_OLDDOB As Date
         Public Property PTD_NEWDOB As Date
         Public Property PTN_OLDYEARAGE As String
         Public Property PTN_NEWYEARAGE As String
