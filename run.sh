@@ -47,6 +47,8 @@ error_log $RUN/nginx/error.log;
 events {}
 http {
     access_log off;
+    client_body_buffer_size 1m;
+    fastcgi_max_temp_file_size 0;
     client_body_temp_path $RUN/nginx;
     fastcgi_temp_path $RUN/nginx;
     proxy_temp_path $RUN/nginx;
@@ -89,7 +91,12 @@ case "${1:-}" in
     test)
         trap stop EXIT
         start
-        WEB_URL="http://127.0.0.1:$WEB_PORT" DB_PORT=$PG_PORT dotnet test "$ROOT/tests/RegistrationTests/RegistrationTests.vbproj" --nologo
+        status=0
+        WEB_URL="http://127.0.0.1:$WEB_PORT" DB_PORT=$PG_PORT dotnet test "$ROOT/tests/RegistrationTests/RegistrationTests.vbproj" \
+            --nologo | tee "$RUN/test.log" || status=$?
+        summary=$(grep -E "Failed: +[0-9]+, Passed: +[0-9]+" "$RUN/test.log" | tail -n 1)
+        [ -n "$summary" ] && echo "$(sed -E 's/.*Passed: +([0-9]+).*/\1/' <<<"$summary") passed, $(sed -E 's/.*Failed: +([0-9]+).*/\1/' <<<"$summary") failed"
+        exit $status
         ;;
     *) echo "usage: $0 start|stop|test" >&2; exit 2 ;;
 esac
