@@ -116,6 +116,15 @@ Public Class Browser
         Return Form("hdnNewPatientID")
     End Function
 
+    ''' <summary>Registers a foreign patient with a national ID and a passport that no other patient has.</summary>
+    Public Function RegisterHolder() As (Number As String, NationalId As String, Passport As String)
+        Open()
+        Dim nationalId = UniqueNationalId("1990"), passport = UniqueName("P")
+        FillPatient(UniqueName("HAS"), "IDS", nationalId:=nationalId)
+        FillPassport(passport)
+        Return (Register(), nationalId, passport)
+    End Function
+
     ''' <summary>A name of letters only that no other test run uses.</summary>
     Public Shared Function UniqueName(ByVal prefix As String) As String
         Return prefix & New String(Guid.NewGuid().ToString("N").Where(AddressOf Char.IsDigit).Take(8).Select(Function(c) ChrW(AscW("A"c) + AscW(c) - AscW("0"c))).ToArray())

@@ -92,12 +92,7 @@ Public Class RegistrationTests
 
     <Fact>
     Public Sub EachRefusalShowsItsMessageAndSavesNothing()
-        Dim existing As New Browser()
-        existing.Open()
-        Dim takenId = Browser.UniqueNationalId("1990"), takenPassport = Browser.UniqueName("P")
-        existing.FillPatient(Browser.UniqueName("HAS"), "IDS", nationalId:=takenId)
-        existing.FillPassport(takenPassport)
-        Dim owner = existing.Register()
+        Dim owner = New Browser().RegisterHolder(), takenId = owner.NationalId, takenPassport = owner.Passport
 
         Dim cases As New List(Of (Change As Action(Of Dictionary(Of String, String)), Message As String)) From {
             (Sub(f) f("PttxtFirstName") = " ", "First name cannot be blank."),
@@ -110,12 +105,12 @@ Public Class RegistrationTests
                  f("PttxtMobile") = "5011"
              End Sub, "Mobile number should be 9 digit ."),
             (Sub(f) f("PttxtEmiratesID") = "784199012345671", "National id is not a valid format."),
-            (Sub(f) f("PttxtEmiratesID") = takenId, "National ID already exists for patient no - " & owner),
+            (Sub(f) f("PttxtEmiratesID") = takenId, "National ID already exists for patient no - " & owner.Number),
             (Sub(f) f("txtPassportNo") = "", "Please enter Passport No."),
             (Sub(f) f("txtExpDate") = "", "Please enter Passport Expiry Date."),
             (Sub(f) f("txtExpDate") = "31/02/2031", "Invalid expiry date"),
             (Sub(f) f("txtExpDate") = "01/01/2020", "Passport expiry date cannot be less than system date"),
-            (Sub(f) f("txtPassportNo") = takenPassport, "Passport number already exists for patient no - " & owner)}
+            (Sub(f) f("txtPassportNo") = takenPassport, "Passport number already exists for patient no - " & owner.Number)}
         For Each refusal In cases
             Dim page As New Browser()
             page.Open()
@@ -219,12 +214,7 @@ Public Class RegistrationTests
 
     <Fact>
     Public Sub UpdateSavesTheChangesWithAnEditLogRowPerField()
-        Dim other As New Browser()
-        other.Open()
-        Dim otherId = Browser.UniqueNationalId("1990"), otherPassport = Browser.UniqueName("P")
-        other.FillPatient(Browser.UniqueName("OTHER"), "PATIENT", nationalId:=otherId)
-        other.FillPassport(otherPassport)
-        Dim otherNumber = other.Register()
+        Dim other = New Browser().RegisterHolder(), otherId = other.NationalId, otherPassport = other.Passport, otherNumber = other.Number
 
         Dim page As New Browser()
         page.Open()
