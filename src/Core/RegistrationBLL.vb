@@ -42,13 +42,9 @@ Namespace Cylaza.Mediware.CAS.Core
                     dto.RefClinicMRNNo, dto.Foreigner, dto.UserCode}
         End Function
 
-        Private Shared Function Marks() As String
-            Dim list(27) As String
-            For i As Integer = 0 To 27
-                list(i) = If(i = 14, String.Format(NationCode, 15, 14), "@p" & (i + 1))
-            Next
-            Return String.Join(", ", list)
-        End Function
+        ''' <summary>The values of SavedColumns: @p1 to @p28, where nc_code (@p15) falls back to the code of the nationality's name (@p14).</summary>
+        Private Shared ReadOnly SavedValues As String =
+            String.Join(", ", Enumerable.Range(1, 28).Select(Function(i) If(i = 15, String.Format(NationCode, 15, 14), "@p" & i)))
 
         Public Function GetMandatoryFieldList(ByVal screen As String) As DataTable
             Return DataAccess.GetTable("SELECT mdc_screen AS ""MDC_SCREEN"", mdc_field AS ""MDC_FIELD"" FROM mandatoryfield WHERE mdc_screen = @p0", screen)
@@ -65,20 +61,16 @@ Namespace Cylaza.Mediware.CAS.Core
         End Function
 
         Public Function GetPatientRegistrationDetails() As DataTable
-            Return DataAccess.GetTable("SELECT opc_nation AS ""OPC_NATION"", opc_nationalidformat AS ""OPC_NATIONALIDFORMAT"", " &
-                                       "opn_lastptno AS ""OPN_LASTPTNO"", opn_ptnolength AS ""OPN_PTNOLENGTH"" FROM regsettings")
+            Return DataAccess.GetTable("SELECT opc_nation AS ""OPC_NATION"", opc_nationalidformat AS ""OPC_NATIONALIDFORMAT"" FROM regsettings")
         End Function
 
         ''' <summary>With no transaction, the number that the next save will take; within one, takes that number for good.</summary>
         Public Function GeneratePatientNo(ByVal tran As NpgsqlTransaction, ByVal prefix As String) As String
-            Dim sql As String = If(tran Is Nothing,
-                "SELECT opn_lastptno + 1, opn_ptnolength FROM regsettings",
-                "UPDATE regsettings SET opn_lastptno = opn_lastptno + 1 RETURNING opn_lastptno, opn_ptnolength")
             Dim dt As DataTable
             If tran Is Nothing Then
-                dt = DataAccess.GetTable(sql)
+                dt = DataAccess.GetTable("SELECT opn_lastptno + 1, opn_ptnolength FROM regsettings")
             Else
-                dt = DataAccess.GetTable(tran.Connection, tran, sql, {})
+                dt = DataAccess.GetTable(tran.Connection, tran, "UPDATE regsettings SET opn_lastptno = opn_lastptno + 1 RETURNING opn_lastptno, opn_ptnolength", {})
             End If
             Return prefix & dt.Rows(0)(0).ToString().PadLeft(CInt(dt.Rows(0)(1)), "0"c)
         End Function
@@ -88,7 +80,7 @@ Namespace Cylaza.Mediware.CAS.Core
             Try
                 Using con As NpgsqlConnection = DataAccess.Open(), tran As NpgsqlTransaction = con.BeginTransaction()
                     dto.PtNo = GeneratePatientNo(tran, "")
-                    DataAccess.Execute(tran, "INSERT INTO patient (pt_no, " & SavedColumns & ") VALUES (@p0, " & Marks() & ")", PatientValues(dto, dto.PtAddress3))
+                    DataAccess.Execute(tran, "INSERT INTO patient (pt_no, " & SavedColumns & ") VALUES (@p0, " & SavedValues & ")", PatientValues(dto, dto.PtAddress3))
                     If dto.Foreigner = "Y" Then SavePassport(tran, dto)
                     tran.Commit()
                     Return dto.PtNo
@@ -104,7 +96,7 @@ Namespace Cylaza.Mediware.CAS.Core
         Public Function UpdateERPatient(ByVal dto As PatientDto, ByVal editLog As patienteditlog, ByVal slno As String) As Object
             Try
                 Using con As NpgsqlConnection = DataAccess.Open(), tran As NpgsqlTransaction = con.BeginTransaction()
-                    Dim updated As Object = DataAccess.Execute(tran, "UPDATE patient SET (" & SavedColumns & ") = (" & Marks() & ") WHERE pt_no = @p0 RETURNING pt_no", PatientValues(dto, dto.PrAdd1))
+                    Dim updated As Object = DataAccess.Execute(tran, "UPDATE patient SET (" & SavedColumns & ") = (" & SavedValues & ") WHERE pt_no = @p0 RETURNING pt_no", PatientValues(dto, dto.PrAdd1))
                     If updated Is Nothing Then Throw New ApplicationException("No patient " & dto.PtNo)
                     If dto.Foreigner = "Y" Then SavePassport(tran, dto)
                     Dim logId As Object = DataAccess.InsertRow(tran, "patienteditlog", "edl_id", editLog, "pt_no", dto.PtNo, "bmc_slno", slno)
