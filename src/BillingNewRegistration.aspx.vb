@@ -413,6 +413,7 @@ Partial Class Billing_BillingNewRegistration
                         RptPatientData.DataSource = dtList
                         RptPatientData.DataBind()
                         btnloadpatient.Style.Add("display", "block")
+                        btnRegistration.Disabled = False
                         Exit Sub
                     End If
                 End If

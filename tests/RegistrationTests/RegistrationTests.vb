@@ -177,6 +177,7 @@ Public Class RegistrationTests
         Assert.Empty(page.Messages())
         Assert.Contains("value=""" & original & """", page.Html)
         Assert.Contains("display:block", page.Element("btnloadpatient"))
+        Assert.Null(Browser.Attribute(page.Element("btnRegistration"), "disabled"))
         Assert.Equal(1, Database.PatientCount(first))
 
         page.Click("btnloadpatient")
