@@ -443,6 +443,8 @@ Partial Class Billing_BillingNewRegistration
         Catch ex As Exception
             Dim genfun As New GenFunction
             genfun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
+            _genfun.RunScript(Me, "ShowError('Error','Failed to save Registration')", False)
+            btnRegistration.Disabled = False
         End Try
 
     End Sub
@@ -1291,6 +1293,8 @@ Partial Class Billing_BillingNewRegistration
         Catch ex As Exception
             Dim logFunc As New GenFunction
             logFunc.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
+            _genfun.RunScript(Me, "ShowError('Error','There is an Error')", False)
+            btnRegistration.Disabled = False
         End Try
     End Sub
 
