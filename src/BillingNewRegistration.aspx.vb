@@ -18,7 +18,6 @@ Partial Class Billing_BillingNewRegistration
 
     Protected Sub btnRegistration_ServerClick(sender As Object, e As EventArgs) Handles btnRegistration.ServerClick
 
-        Dim genFunc As New GenFunction
         Try
 
             If PttxtFirstName.Value.Trim() = "" Then
@@ -258,7 +257,7 @@ Partial Class Billing_BillingNewRegistration
                             Dim strIdYear As String = arrIdlist(1)
                             If PttxtDOB.Value <> "" Then
                                 Dim DateValue As Date
-                                genFunc.ConvertToDate(PttxtDOB.Value, DateValue, "dd/MM/yyyy")
+                                _genfun.ConvertToDate(PttxtDOB.Value, DateValue, "dd/MM/yyyy")
                                 Dim YearValue As Integer
                                 YearValue = DateValue.Year
                                 If strIdYear <> YearValue Then
@@ -287,7 +286,7 @@ Partial Class Billing_BillingNewRegistration
 
                 Dim PassExptdt As Date = Nothing
                 If txtExpDate.Value <> "" Then
-                    If genFunc.ConvertToDate(txtExpDate.Value, PassExptdt, "dd/MM/yyyy") Then
+                    If _genfun.ConvertToDate(txtExpDate.Value, PassExptdt, "dd/MM/yyyy") Then
                         PatientDto.PassExpiryDate = PassExptdt
                     Else
                         RunScript("ShowError('Warning','Invalid expiry date');", False)
@@ -322,7 +321,7 @@ Partial Class Billing_BillingNewRegistration
             If PtcmbGender.SelectedValue <> "Select" Then
                 PatientDto.PtGender = PtcmbGender.SelectedValue
             End If
-            genFunc.ConvertToDate(Me.PttxtDOB.Value.Trim(), PatientDto.PtDOB, "dd/MM/yyyy")
+            _genfun.ConvertToDate(Me.PttxtDOB.Value.Trim(), PatientDto.PtDOB, "dd/MM/yyyy")
             PatientDto.DayAge = CInt(PttxtAgeDays.Value)
             PatientDto.MonthAge = CInt(PttxtAgeMonths.Value)
             PatientDto.YearAge = CInt(PttxtAgeYears.Value)
@@ -441,8 +440,7 @@ Partial Class Billing_BillingNewRegistration
             End If
 
         Catch ex As Exception
-            Dim genfun As New GenFunction
-            genfun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
+            _genfun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
             _genfun.RunScript(Me, "ShowError('Error','Failed to save Registration')", False)
             btnRegistration.Disabled = False
         End Try
@@ -518,8 +516,7 @@ Partial Class Billing_BillingNewRegistration
             btnloadpatient.Style.Remove("display")
             btnloadpatient.Style.Add("display", "none")
         Catch ex As Exception
-            Dim genFunc As New GenFunction
-            genFunc.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
+            _genfun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 
@@ -629,7 +626,6 @@ Partial Class Billing_BillingNewRegistration
     End Sub
 
     Protected Sub btnUpdatePatient_ServerClick(sender As Object, e As EventArgs) Handles btnUpdatePatient.ServerClick
-        Dim genFunc As New GenFunction
         Try
             Dim NewPatientEditLog As New patienteditlog
 
@@ -913,7 +909,7 @@ Partial Class Billing_BillingNewRegistration
                             Dim strIdYear As String = arrIdlist(1)
                             If PttxtDOB.Value <> "" Then
                                 Dim DateValue As Date
-                                genFunc.ConvertToDate(PttxtDOB.Value, DateValue, "dd/MM/yyyy")
+                                _genfun.ConvertToDate(PttxtDOB.Value, DateValue, "dd/MM/yyyy")
                                 Dim YearValue As Integer
                                 YearValue = DateValue.Year
                                 If strIdYear <> YearValue Then
@@ -1149,7 +1145,7 @@ Partial Class Billing_BillingNewRegistration
             If PtcmbGender.SelectedValue <> "Select" Then
                 PatientDto.PtGender = PtcmbGender.SelectedValue
             End If
-            genFunc.ConvertToDate(Me.PttxtDOB.Value.Trim(), PatientDto.PtDOB, "dd/MM/yyyy")
+            _genfun.ConvertToDate(Me.PttxtDOB.Value.Trim(), PatientDto.PtDOB, "dd/MM/yyyy")
             PatientDto.DayAge = CInt(PttxtAgeDays.Value)
             PatientDto.MonthAge = CInt(PttxtAgeMonths.Value)
             PatientDto.YearAge = CInt(PttxtAgeYears.Value)
@@ -1214,7 +1210,7 @@ Partial Class Billing_BillingNewRegistration
 
                 Dim PassExptdt As Date = Nothing
                 If txtExpDate.Value <> "" Then
-                    If genFunc.ConvertToDate(txtExpDate.Value, PassExptdt, "dd/MM/yyyy") Then
+                    If _genfun.ConvertToDate(txtExpDate.Value, PassExptdt, "dd/MM/yyyy") Then
                         PatientDto.PassExpiryDate = PassExptdt
                     Else
                         RunScript("ShowError('Warning','Invalid expiry date');", False)
@@ -1291,8 +1287,7 @@ Partial Class Billing_BillingNewRegistration
             End If
 
         Catch ex As Exception
-            Dim logFunc As New GenFunction
-            logFunc.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
+            _genfun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
             _genfun.RunScript(Me, "ShowError('Error','There is an Error')", False)
             btnRegistration.Disabled = False
         End Try
@@ -1300,7 +1295,6 @@ Partial Class Billing_BillingNewRegistration
 
     Public Sub LoadPatient()
 
-        Dim genfun As New GenFunction
         Try
             If Request("ptno") <> "" Then
                 Dim dtReg As DataTable
@@ -1323,7 +1317,7 @@ Partial Class Billing_BillingNewRegistration
                         PttxtAgeDays.Value = IIf(IsDBNull(dtReg.Rows(0)("PTN_DAYAGE")), "00", dtReg.Rows(0)("PTN_DAYAGE"))
                         RunScript("SetDOB();", True)
                     Else
-                        PttxtDOB.Value = genfun.GetDateString(CType(dtReg.Rows(0)("PTD_DOB"), Date), "dd/MM/yyyy")
+                        PttxtDOB.Value = _genfun.GetDateString(CType(dtReg.Rows(0)("PTD_DOB"), Date), "dd/MM/yyyy")
                         RunScript("PtSetAge('" & PttxtDOB.Value.Trim() & "');", True)
 
                     End If
@@ -1391,7 +1385,7 @@ Partial Class Billing_BillingNewRegistration
                             If IsDBNull(dtpassport.Rows(0)("PASSPORTEXPIRY")) Then
                                 txtExpDate.Value = ""
                             Else
-                                txtExpDate.Value = genfun.GetDateString(CType(dtpassport.Rows(0)("PASSPORTEXPIRY"), Date), "dd/MM/yyyy")
+                                txtExpDate.Value = _genfun.GetDateString(CType(dtpassport.Rows(0)("PASSPORTEXPIRY"), Date), "dd/MM/yyyy")
                             End If
 
 
@@ -1417,8 +1411,7 @@ Partial Class Billing_BillingNewRegistration
 
             End If
         Catch ex As Exception
-            Dim genFunc As New GenFunction
-            genFunc.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
+            _genfun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 
