@@ -390,7 +390,7 @@ Partial Class Billing_BillingNewRegistration
             End If
 
             If chkforeigner.Checked = True Then
-                Dim passnumvaltabl As DataTable = New DataTable
+                Dim passnumvaltabl As DataTable
                 Dim strquery As String = ""
                 strquery = "    AND  CFC_PASSPORTNO =  '" & txtPassportNo.Value.Trim().Replace("'", "''") & "' "
                 strquery += "  AND    NC_CODE =  '" & PthidNationality.Value.Trim().Replace("'", "''") & "' "
@@ -419,8 +419,7 @@ Partial Class Billing_BillingNewRegistration
             End If
 
 
-            Dim RetResult As Object = New Object
-            RetResult = RegistrationBLL.SaveERPatient(PatientDto)
+            Dim RetResult As Object = RegistrationBLL.SaveERPatient(PatientDto)
             If TypeOf RetResult Is String Then
                 If RetResult.ToString.Trim.Length > 0 Then
                     hdnNewPatientID.Value = RetResult.ToString.Trim
@@ -557,7 +556,7 @@ Partial Class Billing_BillingNewRegistration
 
     Public Sub getSalutation()
         Try
-            Dim dt As New Data.DataTable
+            Dim dt As Data.DataTable
             Dim _HmsSvc = New RegistrationBLL
             dt = _HmsSvc.GetSalutationForRegistration("")
             Ptcmbtitle.DataSource = dt
@@ -566,7 +565,7 @@ Partial Class Billing_BillingNewRegistration
             Ptcmbtitle.DataBind()
 
             Dim OpBillBLL As New OPBillBLL
-            Dim dtNationalidformat As New Data.DataTable
+            Dim dtNationalidformat As Data.DataTable
             dtNationalidformat = New RegistrationBLL().GetPatientRegistrationDetails()
             If dtNationalidformat.Rows.Count > 0 Then
                 hdnemiratesidformat.Value = dtNationalidformat.Rows(0)("opc_nationalidformat").ToString.Trim()
@@ -580,8 +579,8 @@ Partial Class Billing_BillingNewRegistration
             PtcmbPatientType.DataValueField = "PT_CODE"
             PtcmbPatientType.DataBind()
 
-            Dim dtpatlang As New DataTable
-            Dim dtpatlangrefine As New DataTable
+            Dim dtpatlang As DataTable
+            Dim dtpatlangrefine As DataTable
             dtpatlang = New RegistrationBLL().GetLanguage
             PtcmbLang.DataSource = dtpatlang
             PtcmbLang.DataTextField = "LGC_DESC"
@@ -613,7 +612,7 @@ Partial Class Billing_BillingNewRegistration
 
     Protected Sub Ptcmbtitle_SelectedIndexChanged(sender As Object, e As EventArgs) Handles Ptcmbtitle.SelectedIndexChanged
         Try
-            Dim dt As New Data.DataTable
+            Dim dt As Data.DataTable
             Dim _HmsSvc = New RegistrationBLL
             dt = _HmsSvc.GetSalutationForRegistration(Ptcmbtitle.SelectedValue)
             If dt.Rows.Count > 0 Then
@@ -1126,7 +1125,7 @@ Partial Class Billing_BillingNewRegistration
             NewPatientEditLog.PTC_NEWSEX = PtcmbGender.SelectedValue
             _genfun.ConvertToDate(Me.PttxtDOB.Value, NewPatientEditLog.PTD_NEWDOB, "dd/MM/yyyy")
             NewPatientEditLog.PTD_TRANSDATE = DateTime.Now
-            NewPatientEditLog.US_CODE = CType(Session("UserCode").ToString, String)
+            NewPatientEditLog.US_CODE = Session("UserCode").ToString
             NewPatientEditLog.PTC_SCREEN = "Billing"
             NewPatientEditLog.PTC_MODULE = "WO"
             NewPatientEditLog.PTC_NEWPTCODE = PtcmbPatientType.SelectedValue
@@ -1250,7 +1249,7 @@ Partial Class Billing_BillingNewRegistration
             End If
 
             If chkforeigner.Checked = True Then
-                Dim dtpassnumval As DataTable = New DataTable
+                Dim dtpassnumval As DataTable
                 Dim strvalquery As String = ""
                 strvalquery = "    AND  CFC_PASSPORTNO =  '" & txtPassportNo.Value.Trim().Replace("'", "''") & "' "
                 strvalquery += "  AND    NC_CODE =  '" & PthidNationality.Value.Trim().Replace("'", "''") & "' "
@@ -1264,8 +1263,8 @@ Partial Class Billing_BillingNewRegistration
                 End If
             End If
             PatientDto.PtNo = Request("ptno")
-            PatientDto.UserCode = CType(Session("UserCode").ToString, String)
-            Dim RetResult As Object = New Object
+            PatientDto.UserCode = Session("UserCode").ToString
+            Dim RetResult As Object
             Dim slno As String = ""
             If Len(Request("BmcSlno")) > 0 Then
                 slno = Request("BmcSlno")
@@ -1343,8 +1342,6 @@ Partial Class Billing_BillingNewRegistration
                             PthidMobNatiolaityCode.Value = IIf(IsDBNull(dtReg.Rows(0)("ptc_ptmobilenccode")), "", dtReg.Rows(0)("ptc_ptmobilenccode"))
                         End If
                     Else
-                        Dim ptMobile As Object
-                        ptMobile = IIf(IsDBNull(dtReg.Rows(0)("PTC_MOBILE")), "", dtReg.Rows(0)("PTC_MOBILE"))
                         PttxtMobile.Value = IIf(IsDBNull(dtReg.Rows(0)("PTC_MOBILE")), "", dtReg.Rows(0)("PTC_MOBILE"))
                     End If
 
@@ -1375,11 +1372,10 @@ Partial Class Billing_BillingNewRegistration
                     PttxtRefMrnNo.Value = IIf(IsDBNull(dtReg.Rows(0)("PTC_REFCLINICPTNO")), "", dtReg.Rows(0)("PTC_REFCLINICPTNO"))
 
 
-                    chkforeigner.Checked = IIf(dtReg.Rows(0)("FOREIGNER").ToString() = "Y", True, False)
+                    chkforeigner.Checked = dtReg.Rows(0)("FOREIGNER").ToString() = "Y"
                     If chkforeigner.Checked = True Then
-                        Dim rbll1 As New PatientBLL
                         Dim dtpassport As DataTable
-                        dtpassport = rbll1.LoadPassportDetails(strPatientNo.Trim())
+                        dtpassport = rbll.LoadPassportDetails(strPatientNo.Trim())
                         If dtpassport.Rows.Count > 0 Then
                             txtPassportNo.Value = IIf(IsDBNull(dtpassport.Rows(0)("PASSNO")), "", dtpassport.Rows(0)("PASSNO"))
                             If IsDBNull(dtpassport.Rows(0)("PASSPORTEXPIRY")) Then
@@ -1417,13 +1413,12 @@ Partial Class Billing_BillingNewRegistration
 
     Private Sub Reset_Control(ByVal control As System.Web.UI.Control)
         Try
-            Dim dtMandatory As New DataTable
+            Dim dtMandatory As DataTable
             Dim regnBll As New RegistrationBLL
             dtMandatory = regnBll.GetMandatoryFieldList("OP NEW REGISTRATION")
             For Each ctrl As System.Web.UI.Control In control.Controls
                 If TypeOf ctrl Is HtmlInputText Then
                     Dim txt As HtmlInputText = CType(ctrl, HtmlInputText)
-                    Dim Id As String = txt.ID
                     Dim strmandatory As String = txt.Attributes("data-manname")
                     If strmandatory <> "" Then
                         If dtMandatory.Select("MDC_FIELD='" & strmandatory & "'").Count > 0 Then
